@@ -72,7 +72,7 @@ Imports Intergraph.GeoMedia.PBasic
             With objConnO
 
                 .Location = text
-                .Mode = GeoMediaMode.gmAccessRead
+                .Mode = GeoMediaMode.gmAccessReadWrite
                 .Type = "Access.GDatabase"
                 .ConnectionName = "Connect2"
                 .Connect()
