@@ -3,6 +3,12 @@ Imports Intergraph.GeoMedia.PClient
 
 Partial Public Class Carrers
 
+    'L'amfitrió crida Activate per començar la comanda: mostra el formulari fins que l'usuari el tanca
+    Public Sub Activate()
+        Dim objFrm As New frmCarrers
+        objFrm.ShowDialog()
+    End Sub
+
     'Registra CARRILS a la taula de classes d'entitats de la base de dades de sortida
     Sub CreateMeta(ByVal nom As String)
         Dim rcdFeatRS As GRecordset
