@@ -42,7 +42,7 @@ Public Class frmCarrers
             TextBox1.Text = ""
         Else
 
-            ' Repeats until CrearTaula succeeds; an empty or cancelled name asks again.
+            ' Repeats until CrearTaula succeeds; an empty or cancelled name ends it.
             While crearbase = False
 
                 'nom entrada
@@ -71,6 +71,8 @@ Public Class frmCarrers
 
                     End If
 
+                Else
+                    Exit While
                 End If
             End While
         End If

@@ -150,6 +150,15 @@ Public Class CarrersTests
     End Sub
 
     <Fact>
+    Public Sub OkAcabaSiEsCancelaElNomDeSortida()
+        txtInput.Text = "mostra"
+        Premer("Command1", "")
+
+        Assert.Single(lstMissatges.Where(Function(m) m = "Base de dades Output"))
+        Assert.Equal({"mostra"}, Directory.GetFiles("warehouses").Select(Function(f) Path.GetFileName(f)))
+    End Sub
+
+    <Fact>
     Public Sub SenseConnexioNovaISortirHoDiuen()
         txtInput.Text = "mostra"
         Premer("Command3")
