@@ -451,6 +451,7 @@ Imports Intergraph.GeoMedia.PBasic
         'Assignem GUID String
         rcdCSSTableRS.MoveFirst()
         strGUID = rcdCSSTableRS.GFields("CSGUID").Value
+        rcdCSSTableRS.Close()
         rcdCSSTableRS = Nothing
         objCSS = Nothing
     End Sub

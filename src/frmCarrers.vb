@@ -85,6 +85,7 @@ Public Class frmCarrers
 
         If coninput = True Then
             carrer.Deactivate()
+            coninput = False
             MsgBox("Desconnexió de les bases de dades, introdueixi si us plau el nom la nova base de dades (input)")
             TextBox1.Text = ""
         Else
@@ -100,6 +101,7 @@ Public Class frmCarrers
 
         If coninput = True Then
             carrer.Deactivate()
+            coninput = False
             MsgBox("Desconnexió de les bases de dades, per sortir de l'aplicació desactiveu la finestra si us plau")
         Else
             MsgBox("Per sortir de l'aplicació desactiveu la finestra si us plau")
