@@ -13,7 +13,7 @@ Public Class frmCarrers
     ''' <summary>
     ''' One carrers instance serves every button, so disconnecting affects what OK connected.
     ''' </summary>
-    Dim carrer As New carrers
+    Dim carrer As New Carrers
     Dim coninput As Boolean
     Dim conoutput As Boolean
     Dim crearbase As Boolean
@@ -79,9 +79,9 @@ Public Class frmCarrers
     End Sub
 
     ''' <summary>
-    ''' Handles Command3, the new input button, not Command2.
+    ''' Handles Command3, the new input button.
     ''' </summary>
-    Private Sub Command2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Command3.Click
+    Private Sub Command3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Command3.Click
 
         If coninput = True Then
             carrer.Deactivate()
@@ -97,7 +97,7 @@ Public Class frmCarrers
     ''' <summary>
     ''' Handles Command2, the exit button; it leaves the form open.
     ''' </summary>
-    Private Sub Command3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Command2.Click
+    Private Sub Command2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Command2.Click
 
         If coninput = True Then
             carrer.Deactivate()
