@@ -236,26 +236,26 @@ Imports Intergraph.GeoMedia.PBasic
 
         'Aquí possar tots els nostres objectes
         'Creem ID
-        objFld = objTbl.CreateField(("ID"), DGMFieldType.gmLong)
+        objFld = objTbl.CreateField("ID", DGMFieldType.gmLong)
         objFld.Attributes = 16 'objFld.Attributes = Achieves_FieldAutoIncrement
         objTbl.GFields.Append(objFld)
         objFld = Nothing
 
         'Creem IDTRAM
-        objFld = objTbl.CreateField(("IDTRAM"), DGMFieldType.gmDouble)
+        objFld = objTbl.CreateField("IDTRAM", DGMFieldType.gmDouble)
         With objFld
             .Attributes = 2  'Achievesfieldrequired
-            .DefaultValue = 0I
+            .DefaultValue = 0
             .Required = False
         End With
         objTbl.GFields.Append(objFld)
         objFld = Nothing
 
         'Creem NUM que és el carril en que es situa
-        objFld = objTbl.CreateField(("NUM"), DGMFieldType.gmDouble)
+        objFld = objTbl.CreateField("NUM", DGMFieldType.gmDouble)
         With objFld
             .Attributes = 2  'Achievesfieldrequired
-            .DefaultValue = 0I
+            .DefaultValue = 0
             .Required = False
         End With
         objTbl.GFields.Append(objFld)
@@ -279,7 +279,7 @@ Imports Intergraph.GeoMedia.PBasic
         End If
 
 
-        objFld = objTbl.CreateField(("VELOCITAT"), DGMFieldType.gmDouble)
+        objFld = objTbl.CreateField("VELOCITAT", DGMFieldType.gmDouble)
         With objFld
             .Attributes = 2  'Achievesfieldrequired
             ' The speed typed by the user only becomes the field default. Rows written by LinAPoly
@@ -291,57 +291,57 @@ Imports Intergraph.GeoMedia.PBasic
         objFld = Nothing
 
         'Creem CBICI, que vol dir si el carril està dedicat a les bicicletes, 1 significarà que sí 0 que no
-        objFld = objTbl.CreateField(("CBICI"), DGMFieldType.gmDouble)
+        objFld = objTbl.CreateField("CBICI", DGMFieldType.gmDouble)
         With objFld
             .Attributes = 2  'Achievesfieldrequired
-            .DefaultValue = 0I
+            .DefaultValue = 0
             .Required = False
         End With
         objTbl.GFields.Append(objFld)
         objFld = Nothing
 
         'Creem CATEGVIAL, la categoria vial, que és categoria del tram vehicular
-        objFld = objTbl.CreateField(("CATEGVIAL"), DGMFieldType.gmDouble)
+        objFld = objTbl.CreateField("CATEGVIAL", DGMFieldType.gmDouble)
         With objFld
             .Attributes = 2  'Achievesfieldrequired
-            .DefaultValue = 0I
+            .DefaultValue = 0
             .Required = False
         End With
         objTbl.GFields.Append(objFld)
         objFld = Nothing
 
         'Creem Peatonal, que serveix per indicar si els vianants poden passar o no
-        objFld = objTbl.CreateField(("PEATONAL"), DGMFieldType.gmDouble)
+        objFld = objTbl.CreateField("PEATONAL", DGMFieldType.gmDouble)
         With objFld
             .Attributes = 2  'Achievesfieldrequired
-            .DefaultValue = 0I
+            .DefaultValue = 0
             .Required = False
         End With
         objTbl.GFields.Append(objFld)
         objFld = Nothing
 
         'Creem Sentit, que indica el sentit que té el carril, si fleixa cap a l'origen o cap al final
-        objFld = objTbl.CreateField(("SENTIT"), DGMFieldType.gmDouble)
+        objFld = objTbl.CreateField("SENTIT", DGMFieldType.gmDouble)
         With objFld
             .Attributes = 2  'Achievesfieldrequired
-            .DefaultValue = 0I
+            .DefaultValue = 0
             .Required = False
         End With
         objTbl.GFields.Append(objFld)
         objFld = Nothing
 
         'Creem AMPLE, que és l'ample del carril
-        objFld = objTbl.CreateField(("AMPLE"), DGMFieldType.gmDouble)
+        objFld = objTbl.CreateField("AMPLE", DGMFieldType.gmDouble)
         With objFld
             .Attributes = 2  'Achievesfieldrequired
-            .DefaultValue = 0I
+            .DefaultValue = 0
             .Required = False
         End With
         objTbl.GFields.Append(objFld)
         objFld = Nothing
 
         'Creem Nom, el nom del carril
-        objFld = objTbl.CreateField(("NOM"), DGMFieldType.gmText)
+        objFld = objTbl.CreateField("NOM", DGMFieldType.gmText)
         With objFld
             .AllowZeroLength = True
             .Attributes = 32
